@@ -119,6 +119,7 @@ Public MustInherit Class TestBase
             Else
                 'Set Test Result and Issue
                 TestResult.Status = TestState.NotTested
+                OnChanged("Status")
                 ' A skipped test still reports completion so tests that depend on it can proceed.
                 OnCompleted()
             End If

@@ -43,6 +43,8 @@ Public Class TestBaseTests
         Dim Skipped = New Probe().AddDependency(First, TestState.Failed).AddDependency(Runs, TestState.Failed)
         Dim Behind = New Probe().AddDependency(Skipped, TestState.NotTested)
         Dim Checks = {Behind, Skipped, Runs, First}
+        Dim SkippedShows As TestState
+        AddHandler Skipped.PropertyChanged, Sub(s, e) If e.PropertyName = "Status" Then SkippedShows = Skipped.Status
 
         For Each Check In Checks
             Check.StartAsync()
@@ -52,6 +54,7 @@ Public Class TestBaseTests
         Assert.True(First.Failed)
         Assert.True(Runs.Passed)
         Assert.Equal(TestState.NotTested, Skipped.Status)
+        Assert.Equal(TestState.NotTested, SkippedShows)
         Assert.Null(DirectCast(Skipped, Probe).RanOn)
         Assert.True(Behind.Passed)
     End Sub
