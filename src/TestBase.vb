@@ -107,13 +107,13 @@ Public MustInherit Class TestBase
             fIsDependencyCheckCompleted = True
 
             'check if all dependencies met
-            Dim DependencyFailure As Boolean = True
-            ' DependencyFailure stays True only if every dependency is met. A single unmet one
+            Dim DependenciesMet As Boolean = True
+            ' DependenciesMet stays True only if every dependency is met. A single unmet one
             ' leaves this test NotTested.
             For Each d In DependsOn.Values
-                If Not d.IsMet Then DependencyFailure = False
+                If Not d.IsMet Then DependenciesMet = False
             Next
-            If DependencyFailure Then
+            If DependenciesMet Then
                 'run the test
                 StartAsync()
             Else
