@@ -191,14 +191,14 @@ Public MustInherit Class TestBase
     End Sub
     Private Sub OnStarted()
         fIsCompleted = False
-        Context.Send(Sub(a0)
+        Context.Send(Sub(unused)
                          RaiseEvent TestStarted(Me, New EventArgs)
                      End Sub, Nothing)
     End Sub
 
     Private Sub OnCompleted()
         fIsCompleted = True
-        Context.Send(Sub(a0)
+        Context.Send(Sub(unused)
                          RaiseEvent TestCompleted(Me, New EventArgs)
                      End Sub, Nothing)
     End Sub
