@@ -161,15 +161,15 @@ Public Class TestPing
     Protected Overrides Function DoTest() As TestResult
         'ping test, trap exceptions
         Try
-            Using o As New Ping
-                Dim r = o.Send(Address)
-                If r.Status = IPStatus.Success Then
+            Using Pinger As New Ping
+                Dim Reply = Pinger.Send(Address)
+                If Reply.Status = IPStatus.Success Then
                     ' RoundtripTime has millisecond resolution, so a reply under 1 ms reads 0 and
                     ' is shown as "<1".
-                    Return New TestResult(String.Format("Ping of BMS Server Successful, response time {0}ms", If(r.RoundtripTime = 0, "<1", r.RoundtripTime.ToString)), TestState.Passed)
+                    Return New TestResult(String.Format("Ping of BMS Server Successful, response time {0}ms", If(Reply.RoundtripTime = 0, "<1", Reply.RoundtripTime.ToString)), TestState.Passed)
                 Else
                     ' The IPStatus name, e.g. TimedOut, tells the user why the ping failed.
-                    Return New TestResult("Ping of BMS Server Failed, " & r.Status.ToString, TestState.Failed)
+                    Return New TestResult("Ping of BMS Server Failed, " & Reply.Status.ToString, TestState.Failed)
                 End If
             End Using
         Catch ex As Exception
