@@ -70,12 +70,12 @@ Public Class TestInternetAccess
         Try
             ' A non-empty reply counts as success. Any "OK " in it is removed before the address
             ' is shown.
-            Dim TestResult = GetCurrentInternetIP(UseProxy, False, 0)
+            Dim Reply = GetCurrentInternetIP(UseProxy, False, 0)
 
-            If Not String.IsNullOrEmpty(TestResult) Then
+            If Not String.IsNullOrEmpty(Reply) Then
                 'Web addition successful
 
-                Return New TestResult(String.Format("Access to ""{0}"" succeeded, public IP address is {1}", TestWebPage(False), TestResult.Replace("OK ", "")), TestState.Passed)
+                Return New TestResult(String.Format("Access to ""{0}"" succeeded, public IP address is {1}", TestWebPage(False), Reply.Replace("OK ", "")), TestState.Passed)
             Else
                 Return New TestResult("Access to """ & TestWebPage(False) & """ failed", TestState.Failed)
             End If
@@ -96,7 +96,7 @@ Public Class TestNetwork
     Protected Overrides Function DoTest() As TestResult
         'network configuration and status
         Try
-            Dim TestResult = ""
+            Dim Report = ""
             ' Only interfaces accepted by IsValidType are listed. An interface that is not up gets
             ' a single line.
             For Each netInterface In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
@@ -104,7 +104,7 @@ Public Class TestNetwork
                 If IsValidType(netInterface.NetworkInterfaceType) Then
                     ' Separates this interface from the previous one, with no blank line before
                     ' the first.
-                    If Not TestResult = "" Then TestResult &= Environment.NewLine
+                    If Not Report = "" Then Report &= Environment.NewLine
                     If netInterface.OperationalStatus = OperationalStatus.Up Then
                         'report on all "up" interfaces
                         Dim AddressSummary = GetAddressString(netInterface.GetIPProperties().UnicastAddresses, False)
@@ -112,30 +112,30 @@ Public Class TestNetwork
                         Dim DNS = GetAddressString(netInterface.GetIPProperties().DnsAddresses, False)
                         ' Speed is in bits per second, so dividing by 1000^2 gives Mbps, e.g.
                         ' 100,000,000 becomes 100.
-                        TestResult &= String.Format("NIC Detected ({0}) Speed:{1}Mbps, Type:{2}", netInterface.Name, netInterface.Speed / 1000 ^ 2, netInterface.NetworkInterfaceType.ToString) & Environment.NewLine
-                        TestResult &= String.Format("        Data Sent/Received: {0}/{1}", netInterface.GetIPv4Statistics.BytesSent.ToFileSizeDisplay(), netInterface.GetIPv4Statistics.BytesReceived.ToFileSizeDisplay()) & Environment.NewLine
-                        TestResult &= String.Format("        DHCP Configured: {0}", netInterface.GetIPProperties.GetIPv4Properties.IsDhcpEnabled) & Environment.NewLine
+                        Report &= String.Format("NIC Detected ({0}) Speed:{1}Mbps, Type:{2}", netInterface.Name, netInterface.Speed / 1000 ^ 2, netInterface.NetworkInterfaceType.ToString) & Environment.NewLine
+                        Report &= String.Format("        Data Sent/Received: {0}/{1}", netInterface.GetIPv4Statistics.BytesSent.ToFileSizeDisplay(), netInterface.GetIPv4Statistics.BytesReceived.ToFileSizeDisplay()) & Environment.NewLine
+                        Report &= String.Format("        DHCP Configured: {0}", netInterface.GetIPProperties.GetIPv4Properties.IsDhcpEnabled) & Environment.NewLine
                         If netInterface.GetIPProperties.GetIPv4Properties.IsDhcpEnabled Then
-                            TestResult &= String.Format("        DHCP Server:") & Environment.NewLine
+                            Report &= String.Format("        DHCP Server:") & Environment.NewLine
                             ' Address lists joined with ", " are split to one indented address per
                             ' line.
-                            TestResult &= String.Format("                    {0}", GetAddressString(netInterface.GetIPProperties().DhcpServerAddresses, False).Replace(", ", Environment.NewLine & "                    ")) & Environment.NewLine
+                            Report &= String.Format("                    {0}", GetAddressString(netInterface.GetIPProperties().DhcpServerAddresses, False).Replace(", ", Environment.NewLine & "                    ")) & Environment.NewLine
                         End If
-                        TestResult &= String.Format("        IP Address:") & Environment.NewLine
-                        TestResult &= String.Format("                    {0}", AddressSummary.Replace(", ", Environment.NewLine & "                    ")) & Environment.NewLine
-                        TestResult &= String.Format("        Default Gateway:") & Environment.NewLine
-                        TestResult &= String.Format("                    {0}", Gateway.Replace(", ", Environment.NewLine & "                    ")) & Environment.NewLine
-                        TestResult &= String.Format("        DNS Servers:") & Environment.NewLine
-                        TestResult &= String.Format("                    {0}", DNS.Replace(", ", Environment.NewLine & "                    "))
+                        Report &= String.Format("        IP Address:") & Environment.NewLine
+                        Report &= String.Format("                    {0}", AddressSummary.Replace(", ", Environment.NewLine & "                    ")) & Environment.NewLine
+                        Report &= String.Format("        Default Gateway:") & Environment.NewLine
+                        Report &= String.Format("                    {0}", Gateway.Replace(", ", Environment.NewLine & "                    ")) & Environment.NewLine
+                        Report &= String.Format("        DNS Servers:") & Environment.NewLine
+                        Report &= String.Format("                    {0}", DNS.Replace(", ", Environment.NewLine & "                    "))
 
                     Else
-                        TestResult &= String.Format("NIC Detected ({0}) however it is not currently connected/operational", netInterface.Name)
+                        Report &= String.Format("NIC Detected ({0}) however it is not currently connected/operational", netInterface.Name)
                     End If
                 End If
             Next
 
             ' Always Info, because this check reports configuration and cannot pass or fail.
-            Return New TestResult(TestResult, TestState.Info)
+            Return New TestResult(Report, TestState.Info)
 
         Catch ex As Exception
             Return New TestResult("Could not obtain Network Information, error occurred: " & ex.Message, ex)
